@@ -12,13 +12,11 @@ Public Class CheckForUpdates
         Dim MyInfo As New UpdateInfo
         Dim latestVersion As String = "Error"
         Try
-            Dim internet As New AdvFuncLib.Internet
-
-            If Not internet.DownloadFile(IniUrl, False, My.Computer.FileSystem.SpecialDirectories.Temp & "\TelriNiaCheckForUpdates.ini") Then
+            If InternetTools.DownloadFile(IniUrl, My.Computer.FileSystem.SpecialDirectories.Temp & "\TelriNiaCheckForUpdates.ini", False, True).Status <> InternetTools.DownloadResult.StatusCodes.Success Then
                 With MyInfo
                     ._Status = UpdateInfo.StatusData.Failed
                     ._LatestVersion = latestVersion
-                    ._MoreInfo = New UpdateInfo.MoreInfoData(UpdateInfo.MoreInfoData.ReasonData.DownloadFailed, "Failed to Download INI File" & vbNewLine & vbNewLine & "Internet Connection Available: " & internet.Connected.ToString())
+                    ._MoreInfo = New UpdateInfo.MoreInfoData(UpdateInfo.MoreInfoData.ReasonData.DownloadFailed, "Failed to Download INI File" & vbNewLine & vbNewLine & "Internet Connection Available: " & InternetTools.IsConnected().ToString())
                 End With
                 Return MyInfo
             End If
@@ -139,13 +137,12 @@ Public Class CheckForUpdates
     ''' <remarks></remarks>
     Public Shared Function Update(ByVal UpdateStatus As UpdateInfo) As Boolean
 
-        Dim internet As New AdvFuncLib.Internet
         Update = False
         Select Case UpdateStatus._Action
             Case UpdateInfo.ActionData.OnlyDownload
-                Return internet.DownloadFile(UpdateStatus._UpdateURL, True, "")
-            Case UpdateInfo.ActionData.RunFromTemp
-                Return internet.OpenBrowser(UpdateStatus._UpdateURL, -1)
+                Return InternetTools.DownloadFile(UpdateStatus._UpdateURL).Status = InternetTools.DownloadResult.StatusCodes.Success
+            Case UpdateInfo.ActionData.RunFromTemp, UpdateInfo.ActionData.OpenWebBrowser
+                Return InternetTools.OpenBrowser(UpdateStatus._UpdateURL)
         End Select
 
 

@@ -200,5 +200,6 @@ Public Class InternetTools
         ' Process.Start hands the address to the shell, which opens it with the default program
         ' for that address type.
         System.Diagnostics.Process.Start(WebAddress)
+        Return True
     End Function
 End Class
