@@ -187,10 +187,10 @@ Public Class InternetTools
         End Property
     End Class
     Public Shared Function IsConnected() As Boolean
-        ' Needs both a network interface and a ping reply from the fixed host. A network that
+        ' Needs both a network interface and a ping reply from the PingAddress setting. A network that
         ' blocks ICMP replies reads as not connected.
         If My.Computer.Network.IsAvailable Then 'checks if a connection to something is there but not if it has internet access
-            If My.Computer.Network.Ping("64.4.31.252") Then 'if we can ping bing.com then a connecton is active
+            If My.Computer.Network.Ping(My.Settings.PingAddress) Then 'if we can ping bing.com then a connecton is active
                 Return True
             End If
         End If

@@ -12,6 +12,17 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        '''<summary>
+        '''The host that InternetTools.IsConnected pings. A program overrides it in its .config (applicationSettings).
+        '''</summary>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("64.4.31.252")> _
+        Public ReadOnly Property PingAddress() As String
+            Get
+                Return CType(Me("PingAddress"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 
