@@ -1,0 +1,162 @@
+Imports System.IO
+Imports System.Net
+Imports System.Text
+Imports System.Windows.Forms
+Imports Xunit
+Imports UpdateInfo = TelriNia.AddTools.CheckForUpdates.UpdateInfo
+Imports DownloadResult = TelriNia.AddTools.InternetTools.DownloadResult
+
+''' <summary>
+''' Update checks and downloads against files served from 127.0.0.1 by an HttpListener.
+''' The dialog tests need a display (Xvfb).
+''' </summary>
+Public Class UpdateTests
+    Private Shared ReadOnly Files As New Concurrent.ConcurrentDictionary(Of String, String)
+    Private Shared ReadOnly Site As String = StartServer()
+
+    Public Sub New()
+        Global.TelriNia.AddTools.My.MySettings.Default("PingAddress") = "127.0.0.1"
+    End Sub
+
+    Private Shared Function StartServer() As String
+        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim prefix As String = "http://127.0.0.1:" & CType(probe.LocalEndpoint, IPEndPoint).Port & "/"
+        probe.Stop()
+        Dim listener As New HttpListener
+        listener.Prefixes.Add(prefix)
+        listener.Start()
+        Dim serve As New Threading.Thread(
+            Sub()
+                Do
+                    Dim context As HttpListenerContext = listener.GetContext()
+                    Dim body As String = Nothing
+                    If Files.TryGetValue(context.Request.Url.AbsolutePath, body) Then
+                        Dim bytes As Byte() = Encoding.ASCII.GetBytes(body)
+                        context.Response.OutputStream.Write(bytes, 0, bytes.Length)
+                    Else
+                        context.Response.StatusCode = 404
+                    End If
+                    context.Response.Close()
+                Loop
+            End Sub)
+        serve.IsBackground = True
+        serve.Start()
+        Return prefix
+    End Function
+
+    ''' <summary>Serves Text at a new address and returns that address.</summary>
+    Private Shared Function Serve(ByVal Name As String, ByVal Text As String) As String
+        Dim path As String = "/" & Guid.NewGuid().ToString("N") & "/" & Name
+        Files(path) = Text
+        Return Site & path.Substring(1)
+    End Function
+
+    Private Shared Function UpdateIni(ByVal Version As String, Optional ByVal Lines As String = "") As String
+        Return Serve("updates.ini", "[Prog]" & vbCrLf & "Version=" & Version & vbCrLf & Lines)
+    End Function
+
+    Private Shared Function TempFile() As String
+        Return Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".zip")
+    End Function
+
+    ''' <summary>
+    ''' Starts a timer that answers the next file dialog: types FileName and clicks Save, or
+    ''' clicks Cancel when FileName is Nothing.
+    ''' </summary>
+    Private Shared Sub AnswerDialog(ByVal FileName As String)
+        Dim answer As New Timer With {.Interval = 200}
+        AddHandler answer.Tick,
+            Sub()
+                For Each dialog As Form In Application.OpenForms
+                    Dim controls As Control() = dialog.Controls.Cast(Of Control).ToArray()
+                    answer.Stop()
+                    If FileName Is Nothing Then
+                        controls.OfType(Of Button).First(Function(b) b.Text = "Cancel").PerformClick()
+                    Else
+                        controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = FileName
+                        controls.OfType(Of Button).First(Function(b) b.Text = "Save").PerformClick()
+                    End If
+                    Return
+                Next
+            End Sub
+        answer.Start()
+    End Sub
+
+    <Theory>
+    <InlineData("1.0.0", "2.0.0")>
+    <InlineData("1.2.3.4", "1.2.3.5")>
+    Public Sub CheckFindsANewerVersion(ByVal Current As String, ByVal Latest As String)
+        Dim info As UpdateInfo = CheckForUpdates.Check(UpdateIni(Latest, "UpdateURL=http://127.0.0.1/new.zip" & vbCrLf & "Action=1"), "Prog", Current)
+        Assert.Equal(UpdateInfo.StatusData.UpdatesReady, info.Status)
+        Assert.Equal(Latest, info.LatestVersion)
+        Assert.Equal("http://127.0.0.1/new.zip", info.UpdateURL)
+        Assert.Equal(UpdateInfo.ActionData.OpenWebBrowser, info.Action)
+    End Sub
+
+    <Fact>
+    Public Sub ASecondCheckReplacesTheFirstOnesIni()
+        Assert.Equal(UpdateInfo.StatusData.UpdatesReady, CheckForUpdates.Check(UpdateIni("2.0.0", "UpdateURL=x"), "Prog", "1.0.0").Status)
+        Dim info As UpdateInfo = CheckForUpdates.Check(UpdateIni("1.2.3"), "Prog", "1.2.3")
+        Assert.Equal(UpdateInfo.StatusData.NoUpdates, info.Status)
+        Assert.Equal("1.2.3", info.LatestVersion)
+    End Sub
+
+    <Fact>
+    Public Sub CheckReportsWhyItFailed()
+        Dim missing As UpdateInfo = CheckForUpdates.Check(Site & "missing.ini", "Prog", "1.0.0")
+        Assert.Equal(UpdateInfo.StatusData.Failed, missing.Status)
+        Assert.Equal(UpdateInfo.MoreInfoData.ReasonData.DownloadFailed, missing.MoreInfo.Reason)
+        Assert.Contains("Internet Connection Available: True", missing.MoreInfo.Text)
+        Assert.Equal(UpdateInfo.MoreInfoData.ReasonData.RetrieveVersionFailed, CheckForUpdates.Check(UpdateIni("2.0.0"), "Other", "1.0.0").MoreInfo.Reason)
+        Assert.Equal(UpdateInfo.MoreInfoData.ReasonData.RetrieveUpdateURLFailed, CheckForUpdates.Check(UpdateIni("2.0.0"), "Prog", "1.0.0").MoreInfo.Reason)
+        Dim notNumeric As UpdateInfo = CheckForUpdates.Check(UpdateIni("1.x.0"), "Prog", "1.0.0")
+        Assert.Equal(UpdateInfo.StatusData.Failed, notNumeric.Status)
+        Assert.Equal(UpdateInfo.MoreInfoData.ReasonData.OtherException, notNumeric.MoreInfo.Reason)
+    End Sub
+
+    <Fact>
+    Public Sub DownloadFileSavesToTheDestinationOnce()
+        Dim target As String = TempFile()
+        Dim address As String = Serve("pack.zip", "payload")
+        Assert.Equal(DownloadResult.StatusCodes.Success, InternetTools.DownloadFile(address, target).Status)
+        Assert.Equal("payload", File.ReadAllText(target))
+        Assert.Equal(DownloadResult.ErrorCodes.DestinationExists, InternetTools.DownloadFile(address, target).ErrorCode)
+    End Sub
+
+    <Fact>
+    Public Sub DownloadFileOfAMissingAddressIsWebsiteDenied()
+        Assert.Equal(DownloadResult.ErrorCodes.WebsiteDenied, InternetTools.DownloadFile(Site & "missing.zip", TempFile()).ErrorCode)
+    End Sub
+
+    <Fact>
+    Public Sub DownloadFileAsksForTheDestination()
+        Dim target As String = TempFile()
+        AnswerDialog(target)
+        Dim result As DownloadResult = InternetTools.DownloadFile(Serve("pack.zip", "payload"))
+        Assert.Equal(DownloadResult.StatusCodes.Success, result.Status)
+        Assert.Equal(target, result.DestinationFilePath)
+        Assert.Equal("payload", File.ReadAllText(target))
+    End Sub
+
+    <Fact>
+    Public Sub CancelingTheDialogIsUserCanceled()
+        AnswerDialog(Nothing)
+        Assert.Equal(DownloadResult.ErrorCodes.UserCanceled, InternetTools.DownloadFile(Serve("pack.zip", "payload")).ErrorCode)
+    End Sub
+
+    <Fact>
+    Public Sub UpdateDownloadsWhereTheDialogSays()
+        Dim info As UpdateInfo = CheckForUpdates.Check(UpdateIni("2.0.0", "UpdateURL=" & Serve("setup.zip", "new version") & vbCrLf & "Action=0"), "Prog", "1.0.0")
+        Assert.Equal(UpdateInfo.ActionData.OnlyDownload, info.Action)
+        Dim target As String = TempFile()
+        AnswerDialog(target)
+        Assert.True(CheckForUpdates.Update(info))
+        Assert.Equal("new version", File.ReadAllText(target))
+    End Sub
+
+    <Fact>
+    Public Sub IsConnectedPingsTheSetting()
+        Assert.True(InternetTools.IsConnected())
+    End Sub
+End Class
