@@ -140,7 +140,7 @@ Public Class CheckForUpdates
         Update = False
         Select Case UpdateStatus._Action
             Case UpdateInfo.ActionData.OnlyDownload
-                Return InternetTools.DownloadFile(UpdateStatus._UpdateURL).Status = InternetTools.DownloadResult.StatusCodes.Success
+                Return InternetTools.DownloadFile(UpdateStatus._UpdateURL, showUI:=True).Status = InternetTools.DownloadResult.StatusCodes.Success
             Case UpdateInfo.ActionData.RunFromTemp, UpdateInfo.ActionData.OpenWebBrowser
                 Return InternetTools.OpenBrowser(UpdateStatus._UpdateURL)
         End Select

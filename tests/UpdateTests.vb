@@ -12,6 +12,7 @@ Imports DownloadResult = TelriNia.AddTools.InternetTools.DownloadResult
 ''' </summary>
 Public Class UpdateTests
     Private Shared ReadOnly Files As New Concurrent.ConcurrentDictionary(Of String, String)
+    Private Shared ReadOnly Released As New Threading.ManualResetEvent(False)
     Private Shared ReadOnly Site As String = StartServer()
 
     Public Sub New()
@@ -31,13 +32,23 @@ Public Class UpdateTests
                 Do
                     Dim context As HttpListenerContext = listener.GetContext()
                     Dim body As String = Nothing
-                    If Files.TryGetValue(context.Request.Url.AbsolutePath, body) Then
-                        Dim bytes As Byte() = Encoding.ASCII.GetBytes(body)
-                        context.Response.OutputStream.Write(bytes, 0, bytes.Length)
-                    Else
-                        context.Response.StatusCode = 404
-                    End If
-                    context.Response.Close()
+                    Try
+                        If context.Request.Url.AbsolutePath = "/held.zip" Then
+                            ' Half of the body now, the rest once Released is set (or 10 s have passed).
+                            context.Response.ContentLength64 = 2000000
+                            context.Response.OutputStream.Write(New Byte(999999) {}, 0, 1000000)
+                            Released.WaitOne(10000)
+                            context.Response.OutputStream.Write(New Byte(999999) {}, 0, 1000000)
+                        ElseIf Files.TryGetValue(context.Request.Url.AbsolutePath, body) Then
+                            Dim bytes As Byte() = Encoding.ASCII.GetBytes(body)
+                            context.Response.OutputStream.Write(bytes, 0, bytes.Length)
+                        Else
+                            context.Response.StatusCode = 404
+                        End If
+                        context.Response.Close()
+                    Catch ex As Exception
+                        ' The client went away: a canceled download.
+                    End Try
                 Loop
             End Sub)
         serve.IsBackground = True
@@ -143,6 +154,23 @@ Public Class UpdateTests
     Public Sub CancelingTheDialogIsUserCanceled()
         AnswerDialog(Nothing)
         Assert.Equal(DownloadResult.ErrorCodes.UserCanceled, InternetTools.DownloadFile(Serve("pack.zip", "payload")).ErrorCode)
+    End Sub
+
+    <Fact>
+    Public Sub DownloadFileShowsItsProgress()
+        Dim target As String = TempFile()
+        Assert.Equal(DownloadResult.StatusCodes.Success, InternetTools.DownloadFile(Serve("pack.zip", "payload"), target, True).Status)
+        Assert.Equal("payload", File.ReadAllText(target))
+    End Sub
+
+    <Fact>
+    Public Sub CancelingTheProgressIsUserCanceledAndLeavesNoFile()
+        Dim target As String = TempFile()
+        AnswerDialog(Nothing)
+        Dim result As DownloadResult = InternetTools.DownloadFile(Site & "held.zip", target, True)
+        Released.Set()
+        Assert.Equal(DownloadResult.ErrorCodes.UserCanceled, result.ErrorCode)
+        Assert.False(File.Exists(target))
     End Sub
 
     <Fact>
