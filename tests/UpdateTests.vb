@@ -35,10 +35,11 @@ Public Class UpdateTests
                     Try
                         If context.Request.Url.AbsolutePath = "/held.zip" Then
                             ' Half of the body now, the rest once Released is set (or 10 s have passed).
-                            context.Response.ContentLength64 = 2000000
-                            context.Response.OutputStream.Write(New Byte(999999) {}, 0, 1000000)
+                            Dim half As Byte() = New Byte(999999) {}
+                            context.Response.ContentLength64 = 2 * half.Length
+                            context.Response.OutputStream.Write(half, 0, half.Length)
                             Released.WaitOne(10000)
-                            context.Response.OutputStream.Write(New Byte(999999) {}, 0, 1000000)
+                            context.Response.OutputStream.Write(half, 0, half.Length)
                         ElseIf Files.TryGetValue(context.Request.Url.AbsolutePath, body) Then
                             Dim bytes As Byte() = Encoding.ASCII.GetBytes(body)
                             context.Response.OutputStream.Write(bytes, 0, bytes.Length)
