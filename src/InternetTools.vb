@@ -4,7 +4,7 @@ Public Class InternetTools
     ''' before any try, so a malformed address throws to the caller. Destination is ByRef and
     ''' receives the path chosen in the dialog.
     ''' </summary>
-    Public Shared Function DownloadFile(ByVal WebAddress As String, Optional ByRef Destination As String = Nothing, Optional showUI As Boolean = False, Optional Overwrite As Boolean = False, Optional FileBrowserTitle As String = "", Optional ParentWindow As IWin32Window = Nothing, Optional Username As String = "", Optional Password As String = "", Optional ConnectionTimeOut As Integer = 100) As DownloadResult
+    Public Shared Function DownloadFile(ByVal WebAddress As String, Optional ByRef Destination As String = Nothing, Optional showUI As Boolean = False, Optional Overwrite As Boolean = False, Optional FileBrowserTitle As String = "", Optional ParentWindow As IWin32Window = Nothing, Optional Username As String = "", Optional Password As String = "", Optional ConnectionTimeOut As Integer = 100000) As DownloadResult
         'below are the variables that will be storing the results of this generic function.
         'this function will need "work" variables that are used locally.
         Dim TheErrorCode As DownloadResult.ErrorCodes
@@ -26,9 +26,8 @@ Public Class InternetTools
             'set the file extension for the save file dialog and the file filters
             TheFileBrowser.DefaultExt = TheExtention
             ' The extension comes from the last URI segment, so ".../pack.zip" gives the filter
-            ' "zip|*.zip|All Files|*.*". A last segment with no extension makes Remove throw here,
-            ' so a blank Destination needs an address ending in a file name with an extension.
-            TheFileBrowser.Filter = TheExtention.Remove(0, 1) & "|*" & TheExtention & "|All Files|*.*"
+            ' "zip|*.zip|All Files|*.*". A last segment with no extension gives "|*|All Files|*.*".
+            TheFileBrowser.Filter = TheExtention.TrimStart("."c) & "|*" & TheExtention & "|All Files|*.*"
             'set the filter dropdown to show the same filter as we are useing to download the pack
             TheFileBrowser.FilterIndex = 1
             'set the file browser window title
@@ -45,8 +44,9 @@ Public Class InternetTools
                     'this section contains error checking for known exceptions
                     Try
                         ' The arguments are username, password, progress UI, timeout in
-                        ' milliseconds (default 100) and overwrite.
-                        My.Computer.Network.DownloadFile(WebAddress, Destination, Username, Password, showUI, ConnectionTimeOut, Overwrite)
+                        ' milliseconds (default 100000) and overwrite. The dialog has already
+                        ' asked the user to confirm replacing an existing file.
+                        My.Computer.Network.DownloadFile(WebAddress, Destination, Username, Password, showUI, ConnectionTimeOut, Overwrite Or TheFileBrowser.OverwritePrompt)
                     Catch ex As System.ArgumentException
                         'the destination for the pack download is an empty string ""
                         TheStatus = DownloadResult.StatusCodes.Fail
@@ -80,6 +80,7 @@ Public Class InternetTools
                     Catch ex As Exception
                         'an unknown error
                         TheStatus = DownloadResult.StatusCodes.Unknown
+                        TheErrorCode = DownloadResult.ErrorCodes.Unknown
                         TheExceptionData = ex
                     End Try
                 ' No exception is stored, and Destination keeps the value the caller passed.

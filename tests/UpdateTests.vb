@@ -33,6 +33,8 @@ Public Class UpdateTests
                     Dim context As HttpListenerContext = listener.GetContext()
                     Dim body As String = Nothing
                     Try
+                        ' A slow server: answers after one second.
+                        If context.Request.Url.AbsolutePath.EndsWith("/slow.zip") Then Threading.Thread.Sleep(1000)
                         If context.Request.Url.AbsolutePath = "/held.zip" Then
                             ' Half of the body now, the rest once Released is set (or 10 s have passed).
                             Dim half As Byte() = New Byte(999999) {}
@@ -95,6 +97,22 @@ Public Class UpdateTests
         answer.Start()
     End Sub
 
+    ''' <summary>Starts a timer that clicks OK in the next message box, such as the overwrite prompt.</summary>
+    Private Shared Sub ConfirmMessageBox()
+        Dim answer As New Timer With {.Interval = 200}
+        AddHandler answer.Tick,
+            Sub()
+                For Each box As Form In Application.OpenForms
+                    For Each ok As Button In box.Controls.OfType(Of Button).Where(Function(b) b.Text = "OK")
+                        answer.Stop()
+                        ok.PerformClick()
+                        Return
+                    Next
+                Next
+            End Sub
+        answer.Start()
+    End Sub
+
     <Theory>
     <InlineData("1.0.0", "2.0.0")>
     <InlineData("1.2.3.4", "1.2.3.5")>
@@ -137,6 +155,13 @@ Public Class UpdateTests
     End Sub
 
     <Fact>
+    Public Sub DownloadFileWaitsForASlowServer()
+        Dim target As String = TempFile()
+        Assert.Equal(DownloadResult.StatusCodes.Success, InternetTools.DownloadFile(Serve("slow.zip", "payload"), target).Status)
+        Assert.Equal("payload", File.ReadAllText(target))
+    End Sub
+
+    <Fact>
     Public Sub DownloadFileOfAMissingAddressIsWebsiteDenied()
         Assert.Equal(DownloadResult.ErrorCodes.WebsiteDenied, InternetTools.DownloadFile(Site & "missing.zip", TempFile()).ErrorCode)
     End Sub
@@ -149,6 +174,11 @@ Public Class UpdateTests
         Assert.Equal(DownloadResult.StatusCodes.Success, result.Status)
         Assert.Equal(target, result.DestinationFilePath)
         Assert.Equal("payload", File.ReadAllText(target))
+        ' An address with no extension, and the user confirms replacing the file picked.
+        AnswerDialog(target)
+        ConfirmMessageBox()
+        Assert.Equal(DownloadResult.StatusCodes.Success, InternetTools.DownloadFile(Serve("latest", "new payload")).Status)
+        Assert.Equal("new payload", File.ReadAllText(target))
     End Sub
 
     <Fact>
