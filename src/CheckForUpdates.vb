@@ -42,11 +42,19 @@ Public Class CheckForUpdates
                     ._Status = UpdateInfo.StatusData.UpdatesReady
                     ._LatestVersion = latestVersion
                     ._UpdateURL = INI.GetValue(My.Computer.FileSystem.SpecialDirectories.Temp & "\TelriNiaCheckForUpdates.ini", ProgramName, "UpdateURL", Nothing)
-                    If ._UpdateURL Is Nothing Then
+                    If ._UpdateURL Is Nothing Or ._UpdateURL = "" Then
                         ._Status = UpdateInfo.StatusData.Failed
                         ._MoreInfo = New UpdateInfo.MoreInfoData(UpdateInfo.MoreInfoData.ReasonData.RetrieveUpdateURLFailed, "Failed to retrieve Update Url from the INI File, ")
                     End If
                     ._Action = CInt(INI.GetValue(My.Computer.FileSystem.SpecialDirectories.Temp & "\TelriNiaCheckForUpdates.ini", ProgramName, "Action", "3"))
+                End With
+                Return MyInfo
+
+            ElseIf CInt(current(0)) > CInt(latest(0)) Then
+                'The installed version is newer than the server's
+                With MyInfo
+                    ._Status = UpdateInfo.StatusData.NoUpdates
+                    ._LatestVersion = latestVersion
                 End With
                 Return MyInfo
 
@@ -63,16 +71,32 @@ Public Class CheckForUpdates
                 End With
                 Return MyInfo
 
+            ElseIf CInt(current(1)) > CInt(latest(1)) Then
+                'The installed version is newer than the server's
+                With MyInfo
+                    ._Status = UpdateInfo.StatusData.NoUpdates
+                    ._LatestVersion = latestVersion
+                End With
+                Return MyInfo
+
             ElseIf CInt(current(2)) < CInt(latest(2)) Then
                 With MyInfo
                     ._Status = UpdateInfo.StatusData.UpdatesReady
                     ._LatestVersion = latestVersion
                     ._UpdateURL = INI.GetValue(My.Computer.FileSystem.SpecialDirectories.Temp & "\TelriNiaCheckForUpdates.ini", ProgramName, "UpdateURL", Nothing)
-                    If ._UpdateURL Is Nothing Then
+                    If ._UpdateURL Is Nothing Or ._UpdateURL = "" Then
                         ._Status = UpdateInfo.StatusData.Failed
                         ._MoreInfo = New UpdateInfo.MoreInfoData(UpdateInfo.MoreInfoData.ReasonData.RetrieveUpdateURLFailed, "Failed to retrieve Update Url from the INI File, ")
                     End If
                     ._Action = CInt(INI.GetValue(My.Computer.FileSystem.SpecialDirectories.Temp & "\TelriNiaCheckForUpdates.ini", ProgramName, "Action", "3"))
+                End With
+                Return MyInfo
+
+            ElseIf CInt(current(2)) > CInt(latest(2)) Then
+                'The installed version is newer than the server's
+                With MyInfo
+                    ._Status = UpdateInfo.StatusData.NoUpdates
+                    ._LatestVersion = latestVersion
                 End With
                 Return MyInfo
 
@@ -81,11 +105,19 @@ Public Class CheckForUpdates
                     ._Status = UpdateInfo.StatusData.UpdatesReady
                     ._LatestVersion = latestVersion
                     ._UpdateURL = INI.GetValue(My.Computer.FileSystem.SpecialDirectories.Temp & "\TelriNiaCheckForUpdates.ini", ProgramName, "UpdateURL", Nothing)
-                    If ._UpdateURL Is Nothing Then
+                    If ._UpdateURL Is Nothing Or ._UpdateURL = "" Then
                         ._Status = UpdateInfo.StatusData.Failed
                         ._MoreInfo = New UpdateInfo.MoreInfoData(UpdateInfo.MoreInfoData.ReasonData.RetrieveUpdateURLFailed, "Failed to retrieve Update Url from the INI File, ")
                     End If
                     ._Action = CInt(INI.GetValue(My.Computer.FileSystem.SpecialDirectories.Temp & "\TelriNiaCheckForUpdates.ini", ProgramName, "Action", "3"))
+                End With
+                Return MyInfo
+
+            ElseIf CInt(current(3)) > CInt(latest(3)) Then
+                'The installed version is newer than the server's
+                With MyInfo
+                    ._Status = UpdateInfo.StatusData.NoUpdates
+                    ._LatestVersion = latestVersion
                 End With
                 Return MyInfo
 
@@ -94,7 +126,7 @@ Public Class CheckForUpdates
                     ._Status = UpdateInfo.StatusData.UpdatesReady
                     ._LatestVersion = latestVersion
                     ._UpdateURL = INI.GetValue(My.Computer.FileSystem.SpecialDirectories.Temp & "\TelriNiaCheckForUpdates.ini", ProgramName, "UpdateURL", Nothing)
-                    If ._UpdateURL Is Nothing Then
+                    If ._UpdateURL Is Nothing Or ._UpdateURL = "" Then
                         ._Status = UpdateInfo.StatusData.Failed
                         ._MoreInfo = New UpdateInfo.MoreInfoData(UpdateInfo.MoreInfoData.ReasonData.RetrieveUpdateURLFailed, "Failed to retrieve Update Url from the INI File, ")
                     End If
@@ -141,7 +173,12 @@ Public Class CheckForUpdates
         Select Case UpdateStatus._Action
             Case UpdateInfo.ActionData.OnlyDownload
                 Return InternetTools.DownloadFile(UpdateStatus._UpdateURL, showUI:=True).Status = InternetTools.DownloadResult.StatusCodes.Success
-            Case UpdateInfo.ActionData.RunFromTemp, UpdateInfo.ActionData.OpenWebBrowser
+            Case UpdateInfo.ActionData.RunFromTemp
+                Dim TempFile As String = IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.Temp, IO.Path.GetFileName(New Uri(UpdateStatus._UpdateURL).LocalPath))
+                If InternetTools.DownloadFile(UpdateStatus._UpdateURL, TempFile, True, True).Status <> InternetTools.DownloadResult.StatusCodes.Success Then Return False
+                System.Diagnostics.Process.Start(TempFile)
+                Return True
+            Case UpdateInfo.ActionData.OpenWebBrowser
                 Return InternetTools.OpenBrowser(UpdateStatus._UpdateURL)
         End Select
 

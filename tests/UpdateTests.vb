@@ -14,6 +14,8 @@ Public Class UpdateTests
     Private Shared ReadOnly Files As New Concurrent.ConcurrentDictionary(Of String, String)
     Private Shared ReadOnly Released As New Threading.ManualResetEvent(False)
     Private Shared ReadOnly Site As String = StartServer()
+    ''' <summary>Served text goes out one byte a character, so a program's bytes can be served too.</summary>
+    Private Shared ReadOnly Latin1 As Encoding = Encoding.GetEncoding(28591)
 
     Public Sub New()
         Global.TelriNia.AddTools.My.MySettings.Default("PingAddress") = "127.0.0.1"
@@ -43,7 +45,7 @@ Public Class UpdateTests
                             Released.WaitOne(10000)
                             context.Response.OutputStream.Write(half, 0, half.Length)
                         ElseIf Files.TryGetValue(context.Request.Url.AbsolutePath, body) Then
-                            Dim bytes As Byte() = Encoding.ASCII.GetBytes(body)
+                            Dim bytes As Byte() = Latin1.GetBytes(body)
                             context.Response.OutputStream.Write(bytes, 0, bytes.Length)
                         Else
                             context.Response.StatusCode = 404
@@ -113,6 +115,25 @@ Public Class UpdateTests
         answer.Start()
     End Sub
 
+    ''' <summary>Compiles a program that writes "ran" to Marker, and returns its path.</summary>
+    Private Shared Function MarkerProgram(ByVal Marker As String) As String
+        Dim program As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".exe")
+        Using compiler As New Microsoft.CSharp.CSharpCodeProvider
+            compiler.CompileAssemblyFromSource(New CodeDom.Compiler.CompilerParameters With {.GenerateExecutable = True, .OutputAssembly = program},
+                "class P { static void Main() { System.IO.File.WriteAllText(@""" & Marker & """, ""ran""); } }")
+        End Using
+        Return program
+    End Function
+
+    ''' <summary>Waits up to ten seconds for a started program to write Marker.</summary>
+    Private Shared Function WaitForMarker(ByVal Marker As String) As String
+        For i = 1 To 100
+            If File.Exists(Marker) Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Return File.ReadAllText(Marker)
+    End Function
+
     <Theory>
     <InlineData("1.0.0", "2.0.0")>
     <InlineData("1.2.3.4", "1.2.3.5")>
@@ -122,6 +143,15 @@ Public Class UpdateTests
         Assert.Equal(Latest, info.LatestVersion)
         Assert.Equal("http://127.0.0.1/new.zip", info.UpdateURL)
         Assert.Equal(UpdateInfo.ActionData.OpenWebBrowser, info.Action)
+    End Sub
+
+    <Theory>
+    <InlineData("2.0.0", "1.5.0")>
+    <InlineData("1.3.0.0", "1.2.9.9")>
+    Public Sub CheckOfAnOlderServerVersionFindsNoUpdates(ByVal Current As String, ByVal Latest As String)
+        Dim info As UpdateInfo = CheckForUpdates.Check(UpdateIni(Latest, "UpdateURL=http://127.0.0.1/old.zip"), "Prog", Current)
+        Assert.Equal(UpdateInfo.StatusData.NoUpdates, info.Status)
+        Assert.Equal(Latest, info.LatestVersion)
     End Sub
 
     <Fact>
@@ -212,6 +242,22 @@ Public Class UpdateTests
         AnswerDialog(target)
         Assert.True(CheckForUpdates.Update(info))
         Assert.Equal("new version", File.ReadAllText(target))
+    End Sub
+
+    <Fact>
+    Public Sub UpdateRunsTheFileFromTempOrOpensTheAddress()
+        Dim marker As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        Dim program As String = MarkerProgram(marker)
+        Dim address As String = Serve(Guid.NewGuid().ToString("N") & ".exe", Latin1.GetString(File.ReadAllBytes(program)))
+        Dim info As UpdateInfo = CheckForUpdates.Check(UpdateIni("2.0.0", "UpdateURL=" & address & vbCrLf & "Action=3"), "Prog", "1.0.0")
+        Assert.True(CheckForUpdates.Update(info))
+        Assert.Equal("ran", WaitForMarker(marker))
+        Assert.True(File.Exists(Path.Combine(Path.GetTempPath(), New Uri(address).Segments.Last())))
+        File.Delete(marker)
+        ' The shell opens the address it is given, here the program itself.
+        info = CheckForUpdates.Check(UpdateIni("2.0.0", "UpdateURL=" & program & vbCrLf & "Action=1"), "Prog", "1.0.0")
+        Assert.True(CheckForUpdates.Update(info))
+        Assert.Equal("ran", WaitForMarker(marker))
     End Sub
 
     <Fact>
