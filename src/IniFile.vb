@@ -98,9 +98,8 @@ Public Class IniFile
             ' characters.
             Dim FileContents As String = IO.File.ReadAllText(FilePath, System.Text.Encoding.GetEncoding(1252))
             ' Parsed sections are appended to any already held. Loading twice keeps both copies,
-            ' and lookups find the first one.
-            FromString(FileContents)
-            Return True
+            ' and lookups find the first one. A file that does not parse whole gives False.
+            Return FromString(FileContents)
         Catch ex As Exception
             Return False
         End Try
@@ -118,14 +117,14 @@ Public Class IniFile
         End Try
     End Function
     ''' <summary>
-    ''' Needs Sections set and every section to hold at least one key. Otherwise the loop throws,
-    ''' and Save turns that into False.
+    ''' Needs Sections set. Otherwise the loop throws, and Save turns that into False. A section
+    ''' with no keys is written as its header alone.
     ''' </summary>
     Public Overrides Function ToString() As String
         Dim TheString As String = ""
         For Each DatSection In _Sections
             TheString &= "[" & DatSection.SectionName & "]" & vbCrLf
-            For Each DatKey In DatSection.Keys
+            For Each DatKey In If(DatSection.Keys, New SectionData.KeyData() {})
                 ' Keys containing "=" are quoted so FromString can tell where the name ends.
                 ' Values are written unchanged.
                 If DatKey.KeyName.Contains("=") Then
@@ -288,7 +287,8 @@ Public Class IniFile
         If SectionIndex = -1 Then
             Return Nothing
         Else
-            ' Expects the section to hold at least one key.
+            ' A section with no keys gives one empty name, as GetAllSections does with no sections.
+            If _Sections(SectionIndex).Keys Is Nothing Then Return New String() {""}
             Dim result(_Sections(SectionIndex).Keys.Length - 1) As String
             For i = 0 To _Sections(SectionIndex).Keys.Length - 1
                 result(i) = _Sections(SectionIndex).Keys(i).KeyName

@@ -64,9 +64,20 @@ Public Class IniTests
     End Sub
 
     <Fact>
-    Public Sub SaveOfASectionWithNoKeysFails()
-        Dim file As New IniFile
-        file.Sections = {New IniFile.SectionData("Empty")}
-        Assert.False(file.Save(TempIni()))
+    Public Sub SetValueLeavesAFileItCannotReadWhole()
+        Dim file As String = TempIni()
+        System.IO.File.WriteAllText(file, "k=v" & vbCrLf & "[A]" & vbCrLf & "x=1")
+        Assert.False(New IniFile().Load(file))
+        Assert.False(INI.SetValue(file, "A", "y", "2"))
+        Assert.Equal("k=v" & vbCrLf & "[A]" & vbCrLf & "x=1", System.IO.File.ReadAllText(file))
+    End Sub
+
+    <Fact>
+    Public Sub ASectionWithNoKeysIsListedAndSaved()
+        Dim file As String = TempIni()
+        System.IO.File.WriteAllText(file, "[Empty]" & vbCrLf & "[A]" & vbCrLf & "x=1")
+        Assert.Equal({""}, INI.GetAllKeys(file, "Empty"))
+        Assert.True(INI.SetValue(file, "A", "y", "2"))
+        Assert.Equal("[Empty]" & vbCrLf & vbCrLf & "[A]" & vbCrLf & "x=1" & vbCrLf & "y=2", System.IO.File.ReadAllText(file))
     End Sub
 End Class
