@@ -34,7 +34,7 @@ Public Class Misc_Tools
         ' The caller's array is shuffled in place, and the same array is returned. An empty array
         ' comes back unchanged.
         For i = 0 To IntArray.Length - 1
-            randIndex = randObj.Next(0, IntArray.Length)
+            randIndex = randObj.Next(i, IntArray.Length)
             tempValue = IntArray(randIndex)
             IntArray(randIndex) = IntArray(i)
             IntArray(i) = tempValue
@@ -46,7 +46,7 @@ Public Class Misc_Tools
         Dim randIndex As Integer
         Dim tempValue As Object
         For i = 0 To ObjectArray.Length - 1
-            randIndex = randObj.Next(0, ObjectArray.Length)
+            randIndex = randObj.Next(i, ObjectArray.Length)
             tempValue = ObjectArray(randIndex)
             ObjectArray(randIndex) = ObjectArray(i)
             ObjectArray(i) = tempValue

@@ -24,18 +24,19 @@ Public Class ToolsTests
     End Sub
 
     <Fact>
-    Public Sub ShufflesKeepTheItemsAndCanLeaveTwoInOrder()
+    Public Sub ShufflesKeepTheItemsAndGiveEveryOrderAsOften()
         Dim ints As Integer() = Misc_Tools.RandomizeIntArray({1, 2, 3, 4, 5})
         Array.Sort(ints)
         Assert.Equal({1, 2, 3, 4, 5}, ints)
-        Dim intsInOrder As Boolean = False
-        Dim objectsInOrder As Boolean = False
-        For i = 1 To 100
-            intsInOrder = intsInOrder OrElse Misc_Tools.RandomizeIntArray({1, 2})(0) = 1
-            objectsInOrder = objectsInOrder OrElse Misc_Tools.RandomizeArray(New Object() {"a", "b"})(0) = "a"
+        ' 30000 shuffles of three items: each of the six orders about 5000 times (sd 65).
+        Dim counts As New Dictionary(Of String, Integer)
+        For i = 1 To 30000
+            For Each order As String In {String.Join("", Misc_Tools.RandomizeIntArray({1, 2, 3})), "o" & String.Join("", Misc_Tools.RandomizeArray(New Object() {1, 2, 3}))}
+                counts(order) = If(counts.ContainsKey(order), counts(order), 0) + 1
+            Next
         Next
-        Assert.True(intsInOrder)
-        Assert.True(objectsInOrder)
+        Assert.Equal(12, counts.Count)
+        Assert.All(counts.Values, Sub(count) Assert.InRange(count, 4700, 5300))
     End Sub
 
     <Fact>
