@@ -315,7 +315,7 @@ Public Class Encryption
         Dim DESDecrypter As ICryptoTransform = EDES.CreateDecryptor
         Dim Buffer() As Byte = Convert.FromBase64String(EncryptedText)
         ' Return a decrypted value as string
-        Return System.Text.Encoding.ASCII.GetString(DESDecrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
+        Return System.Text.Encoding.UTF8.GetString(DESDecrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
     End Function
 
 
@@ -332,7 +332,7 @@ Public Class Encryption
         EDES.Key = HashMD5.ComputeHash((System.Text.Encoding.ASCII.GetBytes(Password)))
         EDES.Mode = CipherMode.ECB
         Dim DESEncrypter As ICryptoTransform = EDES.CreateEncryptor
-        Dim Buffer() As Byte = System.Text.Encoding.ASCII.GetBytes(TextToEncrypt)
+        Dim Buffer() As Byte = System.Text.Encoding.UTF8.GetBytes(TextToEncrypt)
         Return Convert.ToBase64String(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
     End Function
 

@@ -8,6 +8,7 @@ Public Class ToolsTests
         Assert.NotEqual("Hello, TelriNia", secret)
         Assert.Equal("Hello, TelriNia", Encryption.Decrypt("pass phrase", secret))
         Assert.Null(Encryption.Decrypt("pass phrase", ""))
+        Assert.Equal("Grüße, café", Encryption.Decrypt("pass phrase", Encryption.Encrypt("pass phrase", "Grüße, café")))
     End Sub
 
     <Fact>
