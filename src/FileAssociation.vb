@@ -23,7 +23,7 @@ Public Class FileAssociation
 
     End Class
 
-    Private Declare Sub SHChangeNotify Lib "Shell32.dll" (ByVal EventId As Long, ByVal Flags As Integer, ByVal dwItem1 As Object, ByVal dwItem2 As Object)
+    Private Declare Sub SHChangeNotify Lib "Shell32.dll" (ByVal EventId As Integer, ByVal Flags As Integer, ByVal dwItem1 As IntPtr, ByVal dwItem2 As IntPtr)
     ' More Info about each users excluzive setting 
     ' http://msdn.microsoft.com/en-us/library/ms724475(VS.85).aspx
 
@@ -133,9 +133,9 @@ String, ByVal ParamArray Actions() As FileAction) As String
 
     Public Shared Sub RefreshIcons()
         Const SHCNF_IDLIST As Integer = &H0
-        Const SHCNE_ASSOCCHANGED As Long = &H8000000
+        Const SHCNE_ASSOCCHANGED As Integer = &H8000000
 
-        SHChangeNotify(SHCNE_ASSOCCHANGED, SHCNF_IDLIST, Nothing, Nothing)
+        SHChangeNotify(SHCNE_ASSOCCHANGED, SHCNF_IDLIST, IntPtr.Zero, IntPtr.Zero)
 
     End Sub
 
