@@ -77,8 +77,7 @@ Public Class UpdateTests
     End Function
 
     ''' <summary>
-    ''' Starts a timer that answers the next file dialog: types FileName and clicks Save, or
-    ''' clicks Cancel when FileName is Nothing.
+    ''' Starts a timer that answers the next file dialog: types FileName and clicks Save.
     ''' </summary>
     Private Shared Sub AnswerDialog(ByVal FileName As String)
         Dim answer As New Timer With {.Interval = 200}
@@ -87,27 +86,26 @@ Public Class UpdateTests
                 For Each dialog As Form In Application.OpenForms
                     Dim controls As Control() = dialog.Controls.Cast(Of Control).ToArray()
                     answer.Stop()
-                    If FileName Is Nothing Then
-                        controls.OfType(Of Button).First(Function(b) b.Text = "Cancel").PerformClick()
-                    Else
-                        controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = FileName
-                        controls.OfType(Of Button).First(Function(b) b.Text = "Save").PerformClick()
-                    End If
+                    controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = FileName
+                    controls.OfType(Of Button).First(Function(b) b.Text = "Save").PerformClick()
                     Return
                 Next
             End Sub
         answer.Start()
     End Sub
 
-    ''' <summary>Starts a timer that clicks OK in the next message box, such as the overwrite prompt.</summary>
-    Private Shared Sub ConfirmMessageBox()
+    ''' <summary>
+    ''' Starts a timer that clicks the button ButtonText in the next window that has one: Cancel in
+    ''' a file dialog or progress window, OK in a message box such as the overwrite prompt.
+    ''' </summary>
+    Private Shared Sub ClickButton(ByVal ButtonText As String)
         Dim answer As New Timer With {.Interval = 200}
         AddHandler answer.Tick,
             Sub()
-                For Each box As Form In Application.OpenForms
-                    For Each ok As Button In box.Controls.OfType(Of Button).Where(Function(b) b.Text = "OK")
+                For Each window As Form In Application.OpenForms
+                    For Each button As Button In window.Controls.OfType(Of Button).Where(Function(b) b.Text = ButtonText)
                         answer.Stop()
-                        ok.PerformClick()
+                        button.PerformClick()
                         Return
                     Next
                 Next
@@ -206,14 +204,14 @@ Public Class UpdateTests
         Assert.Equal("payload", File.ReadAllText(target))
         ' An address with no extension, and the user confirms replacing the file picked.
         AnswerDialog(target)
-        ConfirmMessageBox()
+        ClickButton("OK")
         Assert.Equal(DownloadResult.StatusCodes.Success, InternetTools.DownloadFile(Serve("latest", "new payload")).Status)
         Assert.Equal("new payload", File.ReadAllText(target))
     End Sub
 
     <Fact>
     Public Sub CancelingTheDialogIsUserCanceled()
-        AnswerDialog(Nothing)
+        ClickButton("Cancel")
         Assert.Equal(DownloadResult.ErrorCodes.UserCanceled, InternetTools.DownloadFile(Serve("pack.zip", "payload")).ErrorCode)
     End Sub
 
@@ -227,7 +225,7 @@ Public Class UpdateTests
     <Fact>
     Public Sub CancelingTheProgressIsUserCanceledAndLeavesNoFile()
         Dim target As String = TempFile()
-        AnswerDialog(Nothing)
+        ClickButton("Cancel")
         Dim result As DownloadResult = InternetTools.DownloadFile(Site & "held.zip", target, True)
         Released.Set()
         Assert.Equal(DownloadResult.ErrorCodes.UserCanceled, result.ErrorCode)
