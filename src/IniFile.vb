@@ -142,12 +142,12 @@ Public Class IniFile
         Try
             ' Splitting on both CR and LF with empty entries removed accepts CRLF, LF or CR line
             ' ends, and blank lines disappear before parsing.
-            Dim lines() As String = IniString.Split(New Char() {ControlChars.Cr, ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
+            Dim lines() As String = IniString.Split(New Char() {ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
             For Each line In lines
                 ' The ";" test runs on the untrimmed line, so only a ";" in the first column marks
                 ' a comment line.
                 If line.Trim.Length > 0 AndAlso Not line.StartsWith(";") Then
-                    If line.ToUpper.StartsWith("[") Then
+                    If line.StartsWith("[") Then
                         'New section
                         If _Sections Is Nothing Then
                             ReDim Preserve _Sections(0)
