@@ -310,7 +310,7 @@ Public Class Encryption
         ' Set up the encryption objects
         Dim EDES As TripleDESCryptoServiceProvider = New TripleDESCryptoServiceProvider
         Dim HashMD5 As MD5CryptoServiceProvider = New MD5CryptoServiceProvider
-        EDES.Key = HashMD5.ComputeHash((System.Text.Encoding.ASCII.GetBytes(Password)))
+        EDES.Key = HashMD5.ComputeHash(System.Text.Encoding.ASCII.GetBytes(Password))
         EDES.Mode = CipherMode.ECB
         Dim DESDecrypter As ICryptoTransform = EDES.CreateDecryptor
         Dim Buffer() As Byte = Convert.FromBase64String(EncryptedText)
@@ -329,7 +329,7 @@ Public Class Encryption
     Public Shared Function Encrypt(ByVal Password As String, ByVal TextToEncrypt As String) As String
         Dim EDES As TripleDESCryptoServiceProvider = New TripleDESCryptoServiceProvider
         Dim HashMD5 As MD5CryptoServiceProvider = New MD5CryptoServiceProvider
-        EDES.Key = HashMD5.ComputeHash((System.Text.Encoding.ASCII.GetBytes(Password)))
+        EDES.Key = HashMD5.ComputeHash(System.Text.Encoding.ASCII.GetBytes(Password))
         EDES.Mode = CipherMode.ECB
         Dim DESEncrypter As ICryptoTransform = EDES.CreateEncryptor
         Dim Buffer() As Byte = System.Text.Encoding.UTF8.GetBytes(TextToEncrypt)

@@ -22,7 +22,7 @@ Public Class CheckForUpdates
             End If
             'This is a Safe Statement, because the function would throw an error
             'If the download failed and it turned to Array of Strings
-            latestVersion = INI.GetValue((My.Computer.FileSystem.SpecialDirectories.Temp & "\TelriNiaCheckForUpdates.ini"), ProgramName, "Version", Nothing)
+            latestVersion = INI.GetValue(My.Computer.FileSystem.SpecialDirectories.Temp & "\TelriNiaCheckForUpdates.ini", ProgramName, "Version", Nothing)
             If latestVersion Is Nothing Or latestVersion = "" Then
                 With MyInfo
                     ._Status = UpdateInfo.StatusData.Failed
