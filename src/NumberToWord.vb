@@ -10,7 +10,7 @@ Public Class NumberToWord
     ''' <summary>
     ''' Covers 0 to 19, so Convert2Digits can hand the whole teens range here without a tens word.
     ''' </summary>
-    Private Shared Function Convert1Digit(ByVal Number As Integer) As String
+    Private Shared Function ConvertBelowTwenty(ByVal Number As Integer) As String
         Select Case Number
             Case 0
                 Return "Zero"
@@ -63,41 +63,41 @@ Public Class NumberToWord
     Private Shared Function Convert2Digits(ByVal Number As Integer) As String
         Select Case Number
             Case 0 To 19
-                Return NumberToWord.Convert1Digit(Number)
+                Return NumberToWord.ConvertBelowTwenty(Number)
             Case 20
                 Return "Twenty"
             Case 21 To 29
                 ' The unit word is lowercased and joined by a space, with no hyphen: 47 gives
                 ' "Forty seven".
-                Return "Twenty " & NumberToWord.Convert1Digit(Number - 20).ToLower
+                Return "Twenty " & NumberToWord.ConvertBelowTwenty(Number - 20).ToLower
             Case 30
                 Return "Thirty"
             Case 31 To 39
-                Return "Thirty " & NumberToWord.Convert1Digit(Number - 30).ToLower
+                Return "Thirty " & NumberToWord.ConvertBelowTwenty(Number - 30).ToLower
             Case 40
                 Return "Forty"
             Case 41 To 49
-                Return "Forty " & NumberToWord.Convert1Digit(Number - 40).ToLower
+                Return "Forty " & NumberToWord.ConvertBelowTwenty(Number - 40).ToLower
             Case 50
                 Return "Fifty"
             Case 51 To 59
-                Return "Fifty " & NumberToWord.Convert1Digit(Number - 50).ToLower
+                Return "Fifty " & NumberToWord.ConvertBelowTwenty(Number - 50).ToLower
             Case 60
                 Return "Sixty"
             Case 61 To 69
-                Return "Sixty " & NumberToWord.Convert1Digit(Number - 60).ToLower
+                Return "Sixty " & NumberToWord.ConvertBelowTwenty(Number - 60).ToLower
             Case 70
                 Return "Seventy"
             Case 71 To 79
-                Return "Seventy " & NumberToWord.Convert1Digit(Number - 70).ToLower
+                Return "Seventy " & NumberToWord.ConvertBelowTwenty(Number - 70).ToLower
             Case 80
                 Return "Eighty"
             Case 81 To 89
-                Return "Eighty " & NumberToWord.Convert1Digit(Number - 80).ToLower
+                Return "Eighty " & NumberToWord.ConvertBelowTwenty(Number - 80).ToLower
             Case 90
                 Return "Ninety"
             Case 91 To 99
-                Return "Ninety " & NumberToWord.Convert1Digit(Number - 90).ToLower
+                Return "Ninety " & NumberToWord.ConvertBelowTwenty(Number - 90).ToLower
         End Select
         Return "N/A"
     End Function
